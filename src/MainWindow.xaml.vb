@@ -66,6 +66,7 @@ Class MainWindow
         End If
 
         CalculateValueAt()
+        CalculateMonthlyVal()
     End Sub
 
     Private Sub dpValueAt_SelectedDateChanged(sender As Object, e As SelectionChangedEventArgs)
@@ -73,8 +74,9 @@ Class MainWindow
     End Sub
 
     Private Sub CalculateValueAt()
-        If cboLoan.SelectedItem Is Nothing Then
+        If cboLoan.SelectedItem Is Nothing OrElse dpValueAt.SelectedDate Is Nothing Then
             txtValueAt.Text = ""
+            txtRateAt.Text = ""
             Exit Sub
         End If
 

@@ -37,8 +37,14 @@ Public Class SortableObservableCollection(Of T)
         mblnSorting = False
     End Sub
 
-    'attaches an AutoSort function to the underlying CollectionChanged event
-    Private Sub SortableObservableCollection_CollectionChanged(ByVal sender As Object, ByVal e As NotifyCollectionChangedEventArgs) Handles Me.CollectionChanged
+    ' Every subscriber gets the change first, so the indexes it carries still hold; the
+    ' AutoSort comes after.
+    Protected Overrides Sub OnCollectionChanged(ByVal e As NotifyCollectionChangedEventArgs)
+        MyBase.OnCollectionChanged(e)
+        SortableObservableCollection_CollectionChanged(Me, e)
+    End Sub
+
+    Private Sub SortableObservableCollection_CollectionChanged(ByVal sender As Object, ByVal e As NotifyCollectionChangedEventArgs)
         ' Skip the Reset raised by our own sort.
         If (mblnSorting) Then Exit Sub
 

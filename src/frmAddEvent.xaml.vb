@@ -11,12 +11,14 @@ Public Class frmAddEvent
     End Sub
 
     ''' <summary>
-    ''' The dialog closes only when the value is numeric. Otherwise it stays open for
-    ''' correction.
+    ''' The dialog closes only when the value is numeric and a date is picked. Otherwise it
+    ''' stays open for correction.
     ''' </summary>
     Private Sub btnOK_Click(sender As Object, e As RoutedEventArgs)
         If Not IsNumeric(txtEvent.Text) Then
             MsgBox("Please enter a numerical value.", MsgBoxStyle.Critical)
+        ElseIf dp.SelectedDate Is Nothing Then
+            MsgBox("Please pick a date.", MsgBoxStyle.Critical)
         Else
             Me.DialogResult = True
         End If

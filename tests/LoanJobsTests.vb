@@ -142,6 +142,17 @@ Public Class LoanJobsTests
     End Sub
 
     <Fact>
+    Public Sub AutoSort_SortsOnlyAfterEverySubscriberHasTheChange()
+        Dim Numbers As New SortableObservableCollection(Of Integer)(True) From {2}
+        Dim Added As Integer
+        AddHandler Numbers.CollectionChanged, Sub(sender, e) If e.Action = Specialized.NotifyCollectionChangedAction.Add Then Added = Numbers(e.NewStartingIndex)
+        Numbers.Add(1)
+
+        Assert.Equal(1, Added)
+        Assert.Equal({1, 2}, Numbers)
+    End Sub
+
+    <Fact>
     Public Sub RateConverter_ConvertsBetweenNominalAndEffective()
         ' 12% nominal compounded monthly is 1.01 ^ 12 - 1 = 12.6825% effective.
         Assert.Equal(0.126825, Loan.EffectiveFromNominal(0.12, 12), 5)
