@@ -235,7 +235,6 @@ Public Class Loan
     ''' and rate come back as 0.
     ''' </summary>
     Public Sub CalculateValueAt(ValueDate As Date, ByRef ValueReturn As Single, ByRef RateReturn As Single)
-        Dim Value As Single
         Dim Days As Single
         Dim Previous As Date = CDate("1900/01/01")
         Dim Rate As Single
@@ -287,7 +286,6 @@ Public Class Loan
     Public Function MonthsRemaining(MonthlyPayment As Single, ValueDate As Date) As Single
         Dim CurrentValue As Single
         Dim PeriodicRate As Single
-        Dim Factor As Single
         Dim CurrentRate As Single
 
         Call CalculateValueAt(ValueDate, CurrentValue, CurrentRate)
@@ -296,8 +294,7 @@ Public Class Loan
         PeriodicRate = NominalFromEffective(CurrentRate, 12)
         PeriodicRate = 1 + (PeriodicRate / 12)
 
-        Factor = MonthlyPayment
-        MonthsRemaining = -Math.Log(1 - (((CurrentValue * (1 - CSng(PeriodicRate ^ -1))) / (Factor * CSng(PeriodicRate ^ -1))))) / Math.Log(PeriodicRate)
+        MonthsRemaining = -Math.Log(1 - (((CurrentValue * (1 - CSng(PeriodicRate ^ -1))) / (MonthlyPayment * CSng(PeriodicRate ^ -1))))) / Math.Log(PeriodicRate)
     End Function
     Private Function CalculateNewValue(PresentValue As Single, Rate As Single, Days As Single) As Single
         ' Converts the effective annual rate to a daily nominal rate and grows the value by it
