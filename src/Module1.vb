@@ -45,7 +45,6 @@ Module DB
         Dim dr As SqlCeDataReader
 
         Dim NewLoan As Loan
-        Dim NewEvent As LoanEvent
         Dim TempTran As Transaction
         Dim TempRC As RateChange
 
@@ -73,10 +72,9 @@ Module DB
                 TempTran.ID = dr("ID")
                 TempTran.EventDate = dr("Date")
                 TempTran.Value = dr("Value")
-                NewEvent = TempTran
                 ' Notes stays unset when the column is null.
-                If Not TypeOf (dr("Notes")) Is DBNull Then NewEvent.Notes = dr("Notes")
-                NewLoan.Events.Add(NewEvent)
+                If Not TypeOf (dr("Notes")) Is DBNull Then TempTran.Notes = dr("Notes")
+                NewLoan.Events.Add(TempTran)
             Loop
             dr.Close()
 
@@ -87,9 +85,8 @@ Module DB
                 TempRC.ID = dr("ID")
                 TempRC.EventDate = dr("Date")
                 TempRC.NewRate = dr("NewRate")
-                NewEvent = TempRC
-                If Not TypeOf (dr("Notes")) Is DBNull Then NewEvent.Notes = dr("Notes")
-                NewLoan.Events.Add(NewEvent)
+                If Not TypeOf (dr("Notes")) Is DBNull Then TempRC.Notes = dr("Notes")
+                NewLoan.Events.Add(TempRC)
             Loop
             dr.Close()
 
